@@ -293,8 +293,8 @@ Public Class clsConsole
                         Case "3030" 'Program clock data (use this, not the Live Clock Feed (Event ID=3636),if possible)
                             Try
                                 ' The layout is chosen only by length. Under 57 bytes it is the
-                                ' clock alone, and over 165 it is the full game record. A length
-                                ' from 57 to 165 changes nothing and raises no event.
+                                ' clock alone, and over 529 it is the full game record. A length
+                                ' from 57 to 529 changes nothing and raises no event.
                                 If b.Length < 57 Then
                                     ' The short form takes six clock characters, 20 to 25. The
                                     ' full form below takes five, 21 to 25.
@@ -306,12 +306,11 @@ Public Class clsConsole
                                     ' packet.
                                     DetermineHighSpeedDrawingByClock(Data_Fields(0))
                                     RaiseEvent DataReady(Data_Fields)
-                                ElseIf b.Length > 165 Then
+                                ElseIf b.Length > 529 Then
                                     'FOR BASKETBALL:
                                     Data_Fields(16) = ""
                                     ' The full form reads up to b(529), so it needs at least 530
-                                    ' bytes. A shorter one throws partway through: the fields set
-                                    ' so far keep their new values, but no DataReady is raised.
+                                    ' bytes.
                                     Dim i As Integer = 0
                                     ' Team names are 20 bytes each: home at 68 to 87 and guest at
                                     ' 88 to 107. CleanWeirdChrs removes the spaces inside a name
@@ -630,10 +629,9 @@ Public Class clsConsole
                         Case "3033"
                             Try
                                 ' The long form reads up to b(55), so it needs at least 56 bytes.
-                                ' At exactly 55 bytes it throws after fields 18 to 31 are set. A
-                                ' length of exactly 54 matches neither branch but still raises
+                                ' A length of 54 or 55 matches neither branch but still raises
                                 ' DataReady with nothing changed.
-                                If b.Length > 54 Then 'Only 5 players
+                                If b.Length > 55 Then 'Only 5 players
                                     Data_Fields(18) = _
                                                   Trim(Chr(b(22)) & Chr(b(23)))
                                     Data_Fields(19) = _
@@ -741,7 +739,7 @@ Public Class clsConsole
                             Try
                                 ' Same length rule as event 3033, applied to guest players in
                                 ' fields 33 to 47.
-                                If b.Length > 54 Then
+                                If b.Length > 55 Then
                                     Data_Fields(33) = _
                                              Trim(Chr(b(22)) & Chr(b(23)))
                                     Data_Fields(34) = _

@@ -74,7 +74,7 @@ Public Class clsConsoleTests
         Feed(Frame("000", sText.Substring(0, 179)))
         Assert.DoesNotContain("DataReady", myEvents)
         Feed(Frame("000", sText))
-        Assert.Equal({"HighSpeed=False", "HighSpeed=False", "DataReady"}, myEvents)
+        Assert.Equal({"HighSpeed=False", "DataReady"}, myEvents)
         Assert.Equal("12:00 2 45 38 3 1 4 2 0 2 1 0 # # 2 0 REDHAWKS LIONS 23 2 12", Fields(0, 21))
         Assert.Equal("45 1 27", Fields(45, 3))
     End Sub
