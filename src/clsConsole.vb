@@ -197,14 +197,14 @@ Public Class clsConsole
     End Sub
     Private Sub ValidatePacket(ByVal b() As Byte)
         'Trim ending bytes to just ETX delimeters 
-        Dim iFirstETX As Integer = Array.FindLastIndex(b, AddressOf ETXFound)
-        Dim iTrimmedLength As Integer = iFirstETX + 1
+        Dim iLastETX As Integer = Array.FindLastIndex(b, AddressOf ETXFound)
+        Dim iTrimmedLength As Integer = iLastETX + 1
         Dim bTrimmed(iTrimmedLength - 1) As Byte
         ' An index of 1 (STX followed directly by ETX) is never parsed. Neither is -1 (no ETX
         ' found), which makes the array above empty.
-        If iFirstETX > 1 Then
+        If iLastETX > 1 Then
             Dim i As Integer = 0
-            For i = 0 To iFirstETX
+            For i = 0 To iLastETX
                 bTrimmed(i) = b(i)
             Next
             If Not (bTrimmed Is Nothing) Then
