@@ -281,7 +281,6 @@ Public Class clsConsole
             sProcId = sProcId.Trim
             sEventId = Str(Hex(b(18)) + Hex(b(19)))
             sEventId = sEventId.Trim
-            Dim sEventDescription As String = ""
         Catch ex As Exception
             bError = True
         End Try
