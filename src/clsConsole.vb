@@ -254,7 +254,7 @@ Public Class clsConsole
             For Each x In sClean
                 If Not String.IsNullOrEmpty(x) Then
                     If Asc(x) > 45 And Asc(x) < 59 Or Asc(x) > 65 And Asc(x) < 90 Or Asc(x) > 61 And Asc(x) < 122 Then
-                        sTemp = sTemp & CStr(x)
+                        sTemp = sTemp & x
                     End If
                 End If
             Next
@@ -286,9 +286,9 @@ Public Class clsConsole
         End Try
         If Not bError Then
             ' A procedure or event ID that matches no case is ignored without an event.
-            Select Case sProcId.ToString
+            Select Case sProcId
                 Case "30" 'Clock Corrections Procedure
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3030" 'Program clock data (use this, not the Live Clock Feed (Event ID=3636),if possible)
                             Try
                                 ' The layout is chosen only by length. Under 57 bytes it is the
@@ -386,18 +386,18 @@ Public Class clsConsole
                                     ' field 14 as it was. The guest uses the same rule at 249-250
                                     ' with ">".
                                     If b(242) = Asc("<") And b(243) = Asc(" ") Then
-                                        Data_Fields(14) = CStr(1)
+                                        Data_Fields(14) = "1"
                                     ElseIf b(242) = Asc("<") And b(243) = Asc("<") Then
-                                        Data_Fields(14) = CStr(2)
+                                        Data_Fields(14) = "2"
                                     ElseIf b(242) = Asc(" ") And b(243) = Asc(" ") Then
-                                        Data_Fields(14) = CStr(0)
+                                        Data_Fields(14) = "0"
                                     End If
                                     If b(249) = Asc(">") And b(250) = Asc(" ") Then
-                                        Data_Fields(15) = CStr(1)
+                                        Data_Fields(15) = "1"
                                     ElseIf b(249) = Asc(">") And b(250) = Asc(">") Then
-                                        Data_Fields(15) = CStr(2)
+                                        Data_Fields(15) = "2"
                                     ElseIf b(249) = Asc(" ") And b(250) = Asc(" ") Then
-                                        Data_Fields(15) = CStr(0)
+                                        Data_Fields(15) = "0"
                                     End If
                                     ' Players come in 7-byte groups: number, fouls and points in
                                     ' two bytes each, then one byte skipped. Home players start at
@@ -479,7 +479,7 @@ Public Class clsConsole
                             End If
                     End Select
                 Case "32" 'Force Clock Count Procedure 
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3039" 'Availiable Clock Data
                             Try
                                 Dim sAvailable As String = ""
@@ -535,18 +535,18 @@ Public Class clsConsole
                                 ' and team fouls at 35-36 and 37-38. Unmatched pairs leave fields
                                 ' 14 and 15 unchanged.
                                 If b(21) = Asc("<") And b(22) = Asc(" ") Then
-                                    Data_Fields(14) = CStr(1)
+                                    Data_Fields(14) = "1"
                                 ElseIf b(21) = Asc("<") And b(22) = Asc("<") Then
-                                    Data_Fields(14) = CStr(2)
+                                    Data_Fields(14) = "2"
                                 ElseIf b(21) = Asc(" ") And b(22) = Asc(" ") Then
-                                    Data_Fields(14) = CStr(0)
+                                    Data_Fields(14) = "0"
                                 End If
                                 If b(28) = Asc(">") And b(29) = Asc(" ") Then
-                                    Data_Fields(15) = CStr(1)
+                                    Data_Fields(15) = "1"
                                 ElseIf b(28) = Asc(">") And b(29) = Asc(">") Then
-                                    Data_Fields(15) = CStr(2)
+                                    Data_Fields(15) = "2"
                                 ElseIf b(28) = Asc(" ") And b(29) = Asc(" ") Then
-                                    Data_Fields(15) = CStr(0)
+                                    Data_Fields(15) = "0"
                                 End If
                                 RaiseEvent DataReady(Data_Fields)
                             Catch ex As Exception
@@ -557,7 +557,7 @@ Public Class clsConsole
                             End If
                     End Select
                 Case "31" 'Load Data Character Procedure
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3037"
                             Try
                                 Data_Fields(2) = Chr(b(22)) & Chr(b(23)) & Chr(b(24))
@@ -624,7 +624,7 @@ Public Class clsConsole
                             End If
                     End Select
                 Case "33" '  User-Defined Label
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3033"
                             Try
                                 ' The long form reads up to b(55), so it needs at least 56 bytes.
@@ -733,7 +733,7 @@ Public Class clsConsole
                             End If
                     End Select
                 Case "34" 'Special Score Board Data Procedure
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3734" '(available for full timeouts ~TO) 
                             Try
                                 ' Same length rule as event 3033, applied to guest players in
@@ -831,7 +831,7 @@ Public Class clsConsole
                             End If
                     End Select
                 Case "35" '  Start Up and Comfirm Procedure
-                    Select Case sEventId.ToString
+                    Select Case sEventId
                         Case "3032" 'Configuration File Data (show victory and bonus codes) 
                             Try
                                 ' No DataReady here either; these three guest fields wait for the
@@ -849,7 +849,7 @@ Public Class clsConsole
                                 Exit Sub
                             End If
                     End Select
-            End Select 'END Select Case sProcId.ToString
+            End Select 'END Select Case sProcId
         End If 'END If Not bError
     End Sub
 
