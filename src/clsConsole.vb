@@ -28,7 +28,7 @@ Public Class clsConsole
     Dim iNextBytePos As Integer = -1
     Const STX As Integer = &H16
     Const ETX As Integer = &H17
-    Public SerialBaudRate As Integer = 19200
+    Public SerialBaudRate As Integer = SerialPortInfo._Baud
     Public mySerialPortInfo As SerialPortInfo
     Public ConsoleDescription As String = "DAK_AS5100_BSK_20231207"
     'Class property to track if it has been initialized
