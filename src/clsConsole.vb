@@ -32,13 +32,13 @@ Public Class clsConsole
     Public mySerialPortInfo As SerialPortInfo
     Public ConsoleDescription As String = "DAK_AS5100_BSK_20231207"
     'Class property to track if it has been initialized
-    Private myINI As Boolean
+    Private myInitialized As Boolean
     Public Property Initialized() As Boolean
         Get
-            Return Me.myINI
+            Return Me.myInitialized
         End Get
         Set(ByVal value As Boolean)
-            Me.myINI = value
+            Me.myInitialized = value
         End Set
     End Property
     Public Enum ReadState
